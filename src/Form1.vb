@@ -37,13 +37,13 @@ Public Class Form1
 
         For k = 0 To rkname.Length - 1
             ssel = rkname(k)
-            If InStr(ssel, "BettingAssistantCom") <> 0 Then
+            If InStr(ssel, "BettingAssistantCom", CompareMethod.Text) <> 0 Then
                 System.Diagnostics.Trace.WriteLine("Deleting key:" & ssel)
                 RegKey.DeleteSubKeyTree(ssel)
             End If
 
 
-            If (ssel = "CLSID" = True Or ssel = "TypeLib") Then
+            If (StrComp(ssel, "CLSID", CompareMethod.Text) = 0 Or StrComp(ssel, "TypeLib", CompareMethod.Text) = 0) Then
                 rkall = RegKey.OpenSubKey(ssel, True)
                 sSubKey = rkall.GetSubKeyNames()
                 For i = 0 To sSubKey.Length - 1
@@ -61,7 +61,7 @@ Public Class Form1
                         End Try
                     Next
                     sSubKey2 = rkIN3.GetSubKeyNames()
-                    If sSubKey2.Length > 0 And ssel = "TypeLib" Then
+                    If sSubKey2.Length > 0 And StrComp(ssel, "TypeLib", CompareMethod.Text) = 0 Then
                         ' Only the first version subkey is checked, and only when it is "1.0".
                         If sSubKey2(0) = "1.0" Then
                             rkIN4 = rkIN3.OpenSubKey(sSubKey2(0))
