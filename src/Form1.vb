@@ -29,7 +29,6 @@ Public Class Form1
         Dim j As Integer
         Dim k As Integer
         Dim values2() As Object
-        Dim rkIn2 As RegistryKey = Nothing
         ' Names are read once up front, so deleting keys inside the loop does not change which
         ' keys are visited.
         rkname = RegKey.GetSubKeyNames()
@@ -90,8 +89,7 @@ Public Class Form1
                         rkIN3.Close()
                         For j = 0 To values.Length - 1
 
-                            Dim sel As String = values(j)
-                            If InStr(sel, "BettingAssistantCom") <> 0 Then
+                            If InStr(values(j), "BettingAssistantCom") <> 0 Then
                                 System.Diagnostics.Trace.WriteLine("Deleting key:" & sSubKey(i))
                                 rkall.DeleteSubKeyTree(sSubKey(i), False)
                             End If
