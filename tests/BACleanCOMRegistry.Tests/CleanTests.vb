@@ -10,7 +10,7 @@ Public Class CleanTests
     ' The component's name, as Form1.vb tests top-level key names for it.
     Private Shared Function ComponentName() As String
         Using source As New StreamReader(GetType(CleanTests).Assembly.GetManifestResourceStream("Form1.vb"))
-            Return Regex.Match(source.ReadToEnd(), "InStr\(ssel, ""([^""]+)""").Groups(1).Value
+            Return Regex.Match(source.ReadToEnd(), "InStr\(rootKeyName, ""([^""]+)""").Groups(1).Value
         End Using
     End Function
 
